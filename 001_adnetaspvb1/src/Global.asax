@@ -1,0 +1,1 @@
+<%@ Application Inherits="adnetaspvb1.Global" %>
