@@ -39,6 +39,7 @@ Public Class WebForm1
         DownloadPackage.Enabled = False
         Dim FileList As String
         Dim strPackageName As String = Path.GetTempFileName()
+        Dim strTempFile As String = strPackageName
 
         strPackageName = Path.GetFileName(strPackageName)
         strPackageName = "c:\inetpub\wwwroot\adpackages\" & strPackageName
@@ -155,6 +156,7 @@ Public Class WebForm1
         File.Delete(strPackageName)
         File.Delete(strZIPName)
         File.Delete(strADScriptName)
+        File.Delete(strTempFile)
 
         If resp = 0 Then
             DownloadPackage.Enabled = True

@@ -41,6 +41,7 @@ Public Class WebForm1Tests
         Assert.Equal({"text2.txt", "Doc1.rtf"}, names)
         Assert.Contains("0=1", script)
         Assert.Contains("203=c:\myapp", script)
+        Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), Path.ChangeExtension(Path.GetFileName(link), ".tmp"))))
     End Sub
 
     <Fact>
