@@ -79,45 +79,45 @@ Public Class WebForm1
 
         lpMoreInfo = "Nothing was zipped"
         resp = adn.ZIPByString(FileList, False, strZIPName)
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Script Not Created"
             resp = adn.CreateADScript(strADScriptName)
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_EXEFILENAME"
-            resp = adn.SetADString(strADScriptName, 101, strEXEName)
+            resp = adn.SetADString(strADScriptName, ADSCRIPT.ADK_EXEFILENAME, strEXEName)
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_ZIPFILENAME"
-            resp = adn.SetADString(strADScriptName, 100, strZIPName)
+            resp = adn.SetADString(strADScriptName, ADSCRIPT.ADK_ZIPFILENAME, strZIPName)
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_PKGTYPE"
             If PackageType.SelectedIndex = 0 Then
-                resp = adn.SetADInt(strADScriptName, 0, 0)
+                resp = adn.SetADInt(strADScriptName, ADSCRIPT.ADK_PKGTYPE, ADPKGTYPE.ADPKG_FULL)
             Else
-                resp = adn.SetADInt(strADScriptName, 0, 1)
+                resp = adn.SetADInt(strADScriptName, ADSCRIPT.ADK_PKGTYPE, ADPKGTYPE.ADPKG_MIN)
             End If
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_PROMPTFORCUSTOM"
-            resp = adn.SetADInt(strADScriptName, 204, 1)
+            resp = adn.SetADInt(strADScriptName, ADSCRIPT.ADK_PROMPTFORCUSTOM, 1)
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_CUSTOMPATH"
 
-            resp = adn.SetADString(strADScriptName, 203, CustomPath.Text)
+            resp = adn.SetADString(strADScriptName, ADSCRIPT.ADK_CUSTOMPATH, CustomPath.Text)
         End If
 
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = "Could Not set script Element: ADK_UITYPE"
-            resp = adn.SetADInt(strADScriptName, 200, 2)
+            resp = adn.SetADInt(strADScriptName, ADSCRIPT.ADK_UITYPE, ADUITYPE.ADUI_CUSTOMIZE)
         End If
 
 
@@ -132,14 +132,14 @@ Public Class WebForm1
         'android2.txt modfier to the script.
         '
 
-        If resp = 0 Then
-            Dim ANDCMD_MEMODIFIER As Integer = 70000
+        If resp = ADRESPONSE.SUCCESS Then
+            Dim ANDCMD_MEMODIFIER As Integer = ADSCRIPT.MEMODIFIER_MIN
             Const ANDTXT_MM_ACTION As Integer = 0
             Const ANDTXT_MM_TITLE As Integer = 1
 
             lpMoreInfo = "Could Not set script Element: MEMODIFIER_ACTION"
-            resp = adn.SetADInt(strADScriptName, ANDCMD_MEMODIFIER + ANDTXT_MM_ACTION, 1)
-            If resp = 0 Then
+            resp = adn.SetADInt(strADScriptName, ANDCMD_MEMODIFIER + ANDTXT_MM_ACTION, ADMEASSIGN.MEA_UIMOD_OVERRIDE)
+            If resp = ADRESPONSE.SUCCESS Then
                 lpMoreInfo = "Could Not set script Element: MEMODIFIER_TITLE"
                 resp = adn.SetADString(strADScriptName, ANDCMD_MEMODIFIER + ANDTXT_MM_TITLE, "My Custom Active Delivery Package")
             End If
@@ -147,10 +147,10 @@ Public Class WebForm1
 
         End If
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             lpMoreInfo = ""
 
-            resp = adn.CreateADPackageEx(strADScriptName, False, 0, 0, 2048, lpMoreInfo)
+            resp = adn.CreateADPackageEx(strADScriptName, False, ADDLREVENT.DLR_CREATE, ADOSTYPE.AD_WIN32, ADMEPACK.ADUSE_EXTERN, lpMoreInfo)
         End If
 
         File.Delete(strPackageName)
@@ -158,7 +158,7 @@ Public Class WebForm1
         File.Delete(strADScriptName)
         File.Delete(strTempFile)
 
-        If resp = 0 Then
+        If resp = ADRESPONSE.SUCCESS Then
             DownloadPackage.Enabled = True
             Dim url As String = Request.RawUrl
 
